@@ -236,6 +236,8 @@ Public Class AppStarter
         ' argument or DLL error, 2 for file not found, an Excel failure or an unexpected
         ' exception.
         p_errorLevel = ParseArguments()
+        ' A task that closed the form already is done.
+        If IsDisposed Then Exit Sub
         ' A visible OK button means a message is waiting for the user; the form then stays open
         ' until OK is pressed.
         If Not btnOK.Visible Then Me.Close()
@@ -418,12 +420,12 @@ Public Class AppStarter
                         secondaryString += "require excel version (depriciated)"
                         wmExcelOption = wmExcelOption + wmExcelOptions.requireVersion
                         argumentCounter += 1
-                    ElseIf arg.Equals("-" & ARG_EXCELCLOSE) Then
+                    ElseIf arg.Equals("-" & ARG_EXCELCLOSE) Or arg.StartsWith("-" & ARG_EXCELCLOSE & ARG_DELIMITER) Then
                         secondaryString += "close excel"
                         closingExcel = True
                         wmTask = wmTask + wmTasks.closeExcel
                         argumentCounter += 1
-                    ElseIf arg.Equals("-" & ARG_EXCELKILL) Then
+                    ElseIf arg.Equals("-" & ARG_EXCELKILL) Or arg.StartsWith("-" & ARG_EXCELKILL & ARG_DELIMITER) Then
                         secondaryString += "kill excel"
                         closingExcel = True
                         wmTask = wmTask + wmTasks.killExcel
@@ -583,12 +585,12 @@ Public Class AppStarter
                     For Each regEntry In myKey.GetValueNames()
                         If regEntry.Length >= "OPEN".Length Then
                             If (LCase(regEntry.Substring(0, Len("OPEN"))) = LCase("OPEN")) Then
+                                ' The highest number after OPEN, whatever order the values come in.
                                 If regEntry.Length > "OPEN".Length Then
                                     anyRegistryIndexPresent = True
-                                    registryMaxEntry = regEntry.Substring(Len("OPEN") + 1)
+                                    If Val(regEntry.Substring(Len("OPEN"))) > Val(registryMaxEntry) Then registryMaxEntry = regEntry.Substring(Len("OPEN"))
                                 Else
                                     anyRegistryIndexPresent = True
-                                    registryMaxEntry = ""
                                 End If
                                 ' Quotes are stripped on both sides so entries compare by bare
                                 ' file name; the value is written back quoted.
@@ -671,7 +673,7 @@ Public Class AppStarter
                                 Else
                                     myKeyWriteable.SetValue("OPEN" & addinIndex, String.Format("""{0}""", myAddin))
                                 End If
-                                Me.line1 = String.Format("Addin added as key {0}", "OPEN" & addinIndex)
+                                Me.line1 = String.Format("Addin added as key {0}", IIf(anyRegistryIndexPresent, "OPEN" & addinIndex, "OPEN"))
                                 Me.line2 = String.Format("""{0}""", myAddin)
                                 btnOK.Visible = True
                             End If
@@ -827,7 +829,7 @@ Public Class AppStarter
 
                     Try
                         XLLocator.loadXLAM = loadXLAM
-                        excel = XLLocator.getExcelInstance(False, addinsToRegister, skipComAddinCheck, ignoreMSStoreinstallations)
+                        excel = XLLocator.getExcelInstance(isBitSet(wmExcelOption, wmExcelOptions.forceNewInstance), addinsToRegister, skipComAddinCheck, ignoreMSStoreinstallations)
 
                         If p_findErrorModeActive Then
                             Try
@@ -1030,7 +1032,8 @@ Public Class AppStarter
 
             End Select
 
-            If p_debugModeActive Then
+            ' A task that closed the form has shown the log already.
+            If p_debugModeActive And Not IsDisposed Then
                 MsgBox(p_log.FileName)
             End If
 

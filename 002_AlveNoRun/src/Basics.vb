@@ -151,7 +151,7 @@ Public Class Basics
         newProcess = Nothing
     End Function
 
-    Public Shared Function fixIt(Optional returnMessage As String = Nothing) As Boolean
+    Public Shared Function fixIt(Optional ByRef returnMessage As String = Nothing) As Boolean
         Try
             ' The result is True unless a file could not be deleted or an unexpected error
             ' occurred; finding no files at all also counts as success.
@@ -265,8 +265,8 @@ Public Class Basics
 
         Dim classid As String = "{0D452EE1-E08F-101A-852E-02608C4D0BB4}" 'findable under HKEY_CLASSES_ROOT\TypeLib
 
-        Dim path64 As String = String.Format("TypeLib\\{0}\\2.0\\0\\win32", classid) '64bit: HKEY_CLASSES_ROOT\
-        Dim path32 As String = String.Format("Software\\Classes\\TypeLib\\{0}\\2.0\\0\\win32", classid) ' 32bit: HKEY_LOCAL_MACHINE\ ...
+        Dim path64 As String = String.Format("TypeLib\{0}\2.0\0\win32", classid) '64bit: HKEY_CLASSES_ROOT\
+        Dim path32 As String = String.Format("Software\Classes\TypeLib\{0}\2.0\0\win32", classid) ' 32bit: HKEY_LOCAL_MACHINE\ ...
         Dim Combo As String = String.Empty
 
         Dim fixVersions As New Dictionary(Of String, String) 'dictionary with versions of fm20.dll files available

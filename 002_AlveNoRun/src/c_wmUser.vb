@@ -77,7 +77,7 @@ Public Class c_wmUser
     ''' <value>Verzeichnisse bis auf das zuletzt, das durch WM-Namen ersetzt werden, als String</value>
     Public ReadOnly Property filename_WithFolderNames() As String
         Get
-            filename_WithFolderNames = Basics.Paths.replacePathByDisplayNames(p_fileName)
+            filename_WithFolderNames = Basics.Paths.replacePathByDisplayNames(filename)
         End Get
     End Property
 
