@@ -81,11 +81,25 @@ Public Class AppRun
         Return Me
     End Function
 
+    Public Shared lastToolError As String = ""
+
+    ''' <summary>What the run printed, with mono's thread dump when it is still running.</summary>
+    Private Function report() As String
+        If Not p_process.HasExited Then
+            Process.Start("kill", "-QUIT " & p_process.Id).WaitForExit()
+            Threading.Thread.Sleep(1000)
+        End If
+        SyncLock Output
+            Return "Output:" & vbLf & Output.ToString
+        End SyncLock
+    End Function
+
     Public Shared Function xdotool(ParamArray args() As String) As String
         Using tool As Process = Process.Start(New ProcessStartInfo("xdotool", String.Join(" ", args.Select(Function(a) """" & a & """"))) With {
                 .UseShellExecute = False, .RedirectStandardOutput = True, .RedirectStandardError = True})
             Dim result As String = tool.StandardOutput.ReadToEnd
             tool.WaitForExit()
+            lastToolError = tool.StandardError.ReadToEnd & " exit " & tool.ExitCode
             Return result.Trim
         End Using
     End Function
@@ -98,7 +112,7 @@ Public Class AppRun
             If found <> "" Then Return found.Split(ChrW(10)).Last
             Threading.Thread.Sleep(150)
         Loop While watch.Elapsed.TotalSeconds < seconds
-        Throw New Xunit.Sdk.XunitException(p_args & ": no window '" & pattern & "'. Output:" & vbLf & Output.ToString)
+        Throw New Xunit.Sdk.XunitException(p_args & ": no window '" & pattern & "' (" & lastToolError & "). " & report())
     End Function
 
     ''' <summary>
@@ -146,8 +160,9 @@ Public Class AppRun
     ''' <summary>The exit code, once the program has ended by itself.</summary>
     Public Function Finish(Optional seconds As Integer = 60) As Integer
         If Not p_process.WaitForExit(seconds * 1000) Then
+            Dim text As String = report()
             p_process.Kill()
-            Throw New Xunit.Sdk.XunitException(p_args & ": still running after " & seconds & " s. Output:" & vbLf & Output.ToString)
+            Throw New Xunit.Sdk.XunitException(p_args & ": still running after " & seconds & " s. " & text)
         End If
         p_process.WaitForExit()
         Return p_process.ExitCode
