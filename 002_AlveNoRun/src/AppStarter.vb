@@ -126,7 +126,7 @@ Public Class AppStarter
     End Enum
 
     ''' <summary>
-    ''' Bit flags combined by adding and tested with isBitSet.
+    ''' Bit flags combined with Or and tested with isBitSet.
     ''' </summary>
     Enum wmExcelOptions
         empty = 0
@@ -232,6 +232,8 @@ Public Class AppStarter
     Dim p_findErrorModeActive As Boolean = False
 
     Private Sub AppStarter_Shown(sender As Object, e As System.EventArgs) Handles MyBase.Shown
+        ' Once per start: Mono raises Shown again each time the silent form is made visible.
+        RemoveHandler MyBase.Shown, AddressOf AppStarter_Shown
         ' The result becomes the process exit code in Close: 0 for success or help, 1 for an
         ' argument or DLL error, 2 for file not found, an Excel failure or an unexpected
         ' exception.
@@ -242,7 +244,7 @@ Public Class AppStarter
         ' until OK is pressed.
         If Not btnOK.Visible Then Me.Close()
 
-        If silent Then
+        If silent And Not IsDisposed Then
             Me.Opacity = 100
             Me.Visible = True
 
@@ -368,7 +370,7 @@ Public Class AppStarter
                     ElseIf arg.StartsWith("-" & ARG_CHECKDLL & ARG_DELIMITER) Then
                         dllsTocheck.Add(arg.Substring(Len("-" & ARG_CHECKDLL & ARG_DELIMITER)))
                         secondaryString += "checkDLL " + dllsTocheck.Last
-                        wmExcelOption = wmExcelOption + wmExcelOptions.checkDLLs
+                        wmExcelOption = wmExcelOption Or wmExcelOptions.checkDLLs
                         argumentCounter += 1
 
                     ElseIf arg.StartsWith("-" & ARG_NOFIX) Then
@@ -381,17 +383,17 @@ Public Class AppStarter
                         argumentCounter += 1
                     ElseIf arg.Equals("-" & ARG_CHECKWMDLLs) Then
                         secondaryString += "check AlveNo DLLs"
-                        wmExcelOption = wmExcelOption + wmExcelOptions.checkWMDLLs
+                        wmExcelOption = wmExcelOption Or wmExcelOptions.checkWMDLLs
                         argumentCounter += 1
                     ElseIf arg.StartsWith("-" & ARG_REGWARN & ARG_DELIMITER) Then
                         RequiredVersion = arg.Substring(Len("-" & ARG_REGWARN & ARG_DELIMITER))
                         secondaryString += "show registration warning for " & RequiredVersion
-                        wmExcelOption = wmExcelOption + wmExcelOptions.showRegistrationWarning
+                        wmExcelOption = wmExcelOption Or wmExcelOptions.showRegistrationWarning
                         argumentCounter += 1
                     ElseIf arg.Equals("-" & ARG_REGWARN) Then
                         RequiredVersion = ""
                         secondaryString += "show registration warning for " & RequiredVersion
-                        wmExcelOption = wmExcelOption + wmExcelOptions.showRegistrationWarning
+                        wmExcelOption = wmExcelOption Or wmExcelOptions.showRegistrationWarning
                         argumentCounter += 1
                     ElseIf arg.Equals("-" & ARG_FINDERROR) Then
                         secondaryString += "Find-Error-Mode on"
@@ -418,7 +420,7 @@ Public Class AppStarter
                         argumentCounter += 1
                     ElseIf arg.StartsWith("-" & ARG_EXCELVERSION) Then
                         secondaryString += "require excel version (depriciated)"
-                        wmExcelOption = wmExcelOption + wmExcelOptions.requireVersion
+                        wmExcelOption = wmExcelOption Or wmExcelOptions.requireVersion
                         argumentCounter += 1
                     ElseIf arg.Equals("-" & ARG_EXCELCLOSE) Or arg.StartsWith("-" & ARG_EXCELCLOSE & ARG_DELIMITER) Then
                         secondaryString += "close excel"
@@ -443,7 +445,7 @@ Public Class AppStarter
                         argumentCounter += 1
                     ElseIf arg.Equals("-" & ARG_EXCELNEWINSTANCE) Then
                         secondaryString += "force new excel instance"
-                        wmExcelOption = wmExcelOption + wmExcelOptions.forceNewInstance
+                        wmExcelOption = wmExcelOption Or wmExcelOptions.forceNewInstance
                         argumentCounter += 1
 
                     ElseIf arg.Equals("-" & ARG_DO_ADDIN_CHECKREG) Then
@@ -1159,6 +1161,8 @@ Public Class AppStarter
             CheckBox1.Text = vbML.ml("WMR_dnsa", "nicht mehr anzeigen")
             btnOK.Visible = True
             p_warningPending = True
+            ' A silent run is hidden while parsing; the warning must be seen to be answered.
+            Me.Visible = True
             Refresh()
             ' Pumps messages without sleeping until btnOK_Click clears p_warningPending. Other
             ' window messages are handled inside this loop while the code that raised the warning

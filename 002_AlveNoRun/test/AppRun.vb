@@ -143,12 +143,29 @@ Public Class AppRun
         Dim id As String = WaitWindow(pattern)
         If bringIntoView Then xdotool("windowmove", id, "0", "0", "windowraise", id)
         Threading.Thread.Sleep(300)
-        Dim info As String = Process.Start(New ProcessStartInfo("xwininfo", "-id " & id) With {.UseShellExecute = False, .RedirectStandardOutput = True}).StandardOutput.ReadToEnd
+        Dim info As String = xwininfo(id)
         Dim x As Integer = CInt(Regex.Match(info, "Absolute upper-left X:\s+(\d+)").Groups(1).Value) + 6
         Dim y As Integer = CInt(Regex.Match(info, "Absolute upper-left Y:\s+(\d+)").Groups(1).Value) + 6
         xdotool("mousemove", CStr(x), CStr(y), "click", button)
         Threading.Thread.Sleep(300)
         Return {x, y}
+    End Function
+
+    Private Shared Function xwininfo(id As String) As String
+        Return Process.Start(New ProcessStartInfo("xwininfo", "-children -stats -id " & id) With {.UseShellExecute = False, .RedirectStandardOutput = True}).StandardOutput.ReadToEnd
+    End Function
+
+    ''' <summary>X, Y, width and height of the top-level window that holds the control matching pattern.</summary>
+    Public Function Frame(pattern As String) As Integer()
+        Dim id As String = WaitWindow(pattern)
+        Do
+            Dim info As String = xwininfo(id)
+            Dim parent As String = Regex.Match(info, "Parent window id: (\S+)").Groups(1).Value
+            If parent = Regex.Match(info, "Root window id: (\S+)").Groups(1).Value Then
+                Return {"Absolute upper-left X:", "Absolute upper-left Y:", "Width:", "Height:"}.Select(Function(f) CInt(Regex.Match(info, f & "\s+(-?\d+)").Groups(1).Value)).ToArray
+            End If
+            id = parent
+        Loop
     End Function
 
     Public ReadOnly Property HasExited As Boolean

@@ -174,8 +174,8 @@ Public Class CommandLineTests
     <Fact>
     Public Sub CheckDLLs_CountsTheCheckedFiles()
         Using app As New AppRun
-            app.Start("-debug", "-dll:wmcalc.dll", "-wmdlls")
-            app.WaitWindow("^5 DLL Files checked OK$")
+            app.Start("-debug", "-dll:wmcalc.dll", "-dll:wmdraw.dll", "-wmdlls")
+            app.WaitWindow("^6 DLL Files checked OK$")
             app.Press()
             app.Press()
             Assert.Equal(0, app.Finish())
@@ -332,12 +332,28 @@ Public Class CommandLineTests
     End Sub
 
     <Fact>
-    Public Sub SilentWithSkippedChecks_RunsThroughWithoutWarning()
+    Public Sub Silent_RunsTheTaskOnce_AndShowsWhatWaitsForOK()
         Using app As New AppRun
             Directory.Delete(Path.GetDirectoryName(app.RegistryFile("CurrentUser", "Software\Microsoft\Office\Excel\Addins\WMExcel201316Addin")), True)
             File.WriteAllText(Path.Combine(app.InstallDir, "book.xlsm"), "")
             Assert.Equal(0, app.Start("-s", "-skipcomaddincheck", "-imst", "book.xlsm").Finish(30))
             Assert.Contains("Visible = True", app.Output.ToString)
+
+            ' The task closes the form itself.
+            Assert.Equal(0, app.Run("-s", "-rsm"))
+            Assert.Matches("ExcelStartupMethod""[^<]*>\s*<value>methodToBeDetermined<", app.UserConfig)
+
+            app.Start("-s", "missing.xlsx")
+            app.WaitWindow("^File not found: missing.xlsx$")
+            app.ClickOK()
+            Assert.Equal(2, app.Finish())
+
+            app.Output.Clear()
+            app.Start("-s", "book.xlsm")
+            app.WaitWindow("^The AlveNo COM add-in is not installed$")
+            app.ClickOK()
+            Assert.Equal(0, app.Finish())
+            Assert.Single(Text.RegularExpressions.Regex.Matches(app.Output.ToString, "Workbooks\.Open .*book\.xlsm"))
         End Using
     End Sub
 
@@ -355,9 +371,23 @@ Public Class CommandLineTests
     End Sub
 
     <Fact>
-    Public Sub ContextMenu_Beenden_EndsTheProgram()
+    Public Sub Window_DragsUpAndDownAtItsFreeEdge_ContextMenuBeendenEnds()
         Using app As New AppRun
             app.Start("-zz")
+            Dim before As Integer() = app.Frame("^Wrong Arguments in command")
+            Dim x As Integer = before(0) + before(2) - 2
+            Dim y As Integer = before(1) + before(3) \ 2
+            AppRun.xdotool("mousemove", CStr(x), CStr(y), "mousedown", "1")
+            For Each up As Integer In {60, 100}
+                Threading.Thread.Sleep(300)
+                AppRun.xdotool("mousemove", CStr(x + 50), CStr(y - up))
+            Next
+            Threading.Thread.Sleep(300)
+            AppRun.xdotool("mouseup", "1")
+            Threading.Thread.Sleep(300)
+            Dim after As Integer() = app.Frame("^Wrong Arguments in command")
+            Assert.Equal({0, before(1) - 100}, {after(0), after(1)})
+
             Dim at As Integer() = app.Click("^Wrong Arguments in command", button:="3")
             AppRun.xdotool("mousemove", CStr(at(0) + 40), CStr(at(1) + 12), "click", "1")
             Assert.Equal(1, app.Finish())
