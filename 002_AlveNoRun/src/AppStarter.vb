@@ -612,12 +612,12 @@ Public Class AppStarter
                                                 If Not IsRunAsAdmin() Then
                                                     ' Launch itself as administrator
                                                     Dim proc As New ProcessStartInfo
-                                                    proc.UseShellExecute = False
+                                                    proc.UseShellExecute = True
                                                     proc.WorkingDirectory = Environment.CurrentDirectory
                                                     proc.FileName = Application.ExecutablePath
-                                                    ' The relaunch gets only this add-in's argument;
-                                                    ' other arguments of this run are not passed on.
-                                                    proc.Arguments = "-" & ARG_INST_ADDIN & ":" & myAddin
+                                                    ' The relaunch gets only this add-in's argument,
+                                                    ' quoted; other arguments of this run are not passed on.
+                                                    proc.Arguments = """-" & ARG_INST_ADDIN & ":" & myAddin & """"
                                                     proc.Verb = "runas"
                                                     Process.Start(proc)
                                                     Application.Exit()
@@ -627,6 +627,7 @@ Public Class AppStarter
                                             End Try
                                         Else
                                             myKeyWriteable.SetValue(regEntry, String.Format("""{0}""", myAddin))
+                                            myKeyWriteable.Close()
                                             Me.line1 = String.Format("Addin newly set as key {0}", regEntry)
                                             Me.line2 = String.Format("""{0}""", myAddin)
                                             btnOK.Visible = True
@@ -659,10 +660,10 @@ Public Class AppStarter
                                 If Not IsRunAsAdmin() Then
                                     ' Launch itself as administrator
                                     Dim proc As New ProcessStartInfo
-                                    proc.UseShellExecute = False
+                                    proc.UseShellExecute = True
                                     proc.WorkingDirectory = Environment.CurrentDirectory
                                     proc.FileName = Application.ExecutablePath
-                                    proc.Arguments = "-" & ARG_INST_ADDIN & ":" & myAddin
+                                    proc.Arguments = """-" & ARG_INST_ADDIN & ":" & myAddin & """"
                                     proc.Verb = "runas"
                                     Process.Start(proc)
                                     Application.Exit()
@@ -675,6 +676,7 @@ Public Class AppStarter
                                 Else
                                     myKeyWriteable.SetValue("OPEN" & addinIndex, String.Format("""{0}""", myAddin))
                                 End If
+                                myKeyWriteable.Close()
                                 Me.line1 = String.Format("Addin added as key {0}", IIf(anyRegistryIndexPresent, "OPEN" & addinIndex, "OPEN"))
                                 Me.line2 = String.Format("""{0}""", myAddin)
                                 btnOK.Visible = True
@@ -683,6 +685,7 @@ Public Class AppStarter
                         End Try
                     End If
                 Next myAddin
+                myKey.Close()
 
             End If
 
@@ -1048,7 +1051,7 @@ Public Class AppStarter
                 Dim msgResult As MsgBoxResult = MsgBox(String.Format("Beim Programmstart ist ein Fehler an der Stelle {0} aufgetreten." & vbNewLine & vbNewLine &
                                          "Versuchen Sie das Programm direkt zu starten oder installieren Sie die Anwendung erneut." & vbNewLine & vbNewLine &
                                          "Aufruf: {1}, {2}" & vbNewLine & "{3}",
-                                         newMilestone, AssemblyFileName, My.Application.CommandLineArgs.ToString, ex.ToString),
+                                         newMilestone, AssemblyFileName, String.Join(" ", My.Application.CommandLineArgs), ex.ToString),
                                          MsgBoxStyle.OkCancel Or MsgBoxStyle.Critical, "Fehler beim Programmstart")
                 If msgResult = MsgBoxResult.Ok Then
                     If p_debugModeActive Then
@@ -1059,7 +1062,7 @@ Public Class AppStarter
                 MsgBox(String.Format("Beim Programmstart ist ein Fehler an der Stelle {0} aufgetreten." & vbNewLine & vbNewLine &
                                          "Versuchen Sie das Programm direkt zu starten oder installieren Sie die Anwendung erneut." & vbNewLine & vbNewLine &
                                          "Aufruf: {1}, {2}" & vbNewLine & "{3}",
-                                         "", AssemblyFileName, My.Application.CommandLineArgs.ToString, ex.ToString),
+                                         "", AssemblyFileName, String.Join(" ", My.Application.CommandLineArgs), ex.ToString),
                                          MsgBoxStyle.Critical, "Fehler beim Programmstart")
             End If
             Return 2

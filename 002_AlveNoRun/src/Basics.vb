@@ -148,6 +148,7 @@ Public Class Basics
 
             End Try
         End If
+        newProcess.Dispose()
         newProcess = Nothing
     End Function
 
@@ -171,7 +172,7 @@ Public Class Basics
             Dim MSForms_typeLib_TempExcel8 As String
             Dim MSForms_typeLib_TempVBE As String
 
-            MSForms_typeLib_LocalApplicationData = System.Environment.GetFolderPath(System.Environment.SpecialFolder.ApplicationData)
+            MSForms_typeLib_LocalApplicationData = System.Environment.GetFolderPath(System.Environment.SpecialFolder.LocalApplicationData)
             MSForms_typeLib_LocalApplicationData = IO.Path.Combine(MSForms_typeLib_LocalApplicationData, "microsoft\forms")
 
             MSForms_typeLib_RoamingApplicationData = System.Environment.GetEnvironmentVariable("appdata")
@@ -431,16 +432,22 @@ SKIPCURRENTFILE:
                     If doCopy Then
                         ' The three helper runs happen strictly one after another because
                         ' shellExecute waits for each UAC_Actions.exe run to end: backup
-                        ' first, then the copy, then the registration. Every copy is preceded
-                        ' by copying the registered FM20.dll (Combo) to Combo plus ".ori"; the
-                        ' file at registerFile gets no backup of its own.
-                        runAsAdmin(String.Format("-copy ""{0}"" ""{1}""", Combo, Combo + ".ori"))
+                        ' first, then the copy, then the registration. The first copy is
+                        ' preceded by copying the registered FM20.dll (Combo) to Combo plus
+                        ' ".ori", so the backup keeps the original; the file at registerFile
+                        ' gets no backup of its own.
+                        If forms20FileOld = "" Then
+                            forms20FileOld = Combo + ".ori"
+                            runAsAdmin(String.Format("-copy ""{0}"" ""{1}""", Combo, forms20FileOld))
+                        End If
                         runAsAdmin(String.Format("-copy ""{0}"" ""{1}""", fm20File, registerFile))
                         If doRegister Then
                             runAsAdmin(String.Format("-regsvr32 ""{0}""", registerFile))
                         End If
                     End If
                 Next
+                ' True once the files of the chosen version have been handled.
+                checkFM20Version = True
             End If
 
 
@@ -663,16 +670,19 @@ QUICKEXIT:
                 Dim round As Boolean
                 round = (Result = Math.Truncate(Result))
 
-                digitsLeft = Len(CStr(Math.Truncate(Result)))
+                ' The minus sign is no digit; below one, the zeros after the separator count
+                ' negative, so 0.00457 with digits 3 keeps five decimals.
+                digitsLeft = Len(CStr(Math.Truncate(Math.Abs(Result))))
+                If Math.Abs(Result) < 1 Then digitsLeft = Math.Floor(Math.Log10(Math.Abs(Result))) + 1
 
                 ' Missing decimals are padded with zeros up to digits. 12 with digits 4 gives
                 ' "12.00". 3.14159 with digits 3 rounds to 3.14 and, with one digit before the
                 ' separator, is formatted as F2, giving "3.14". CStr and String.Format follow
                 ' the current culture's decimal separator.
                 If round Then
-                    If Len(CStr(Result)) < digits Then
+                    If Len(CStr(Math.Abs(Result))) < digits Then
                         'return Double value rounded
-                        Return String.Format("{0:F" & CStr(digits - Len(CStr(Result))) & "}", Result)
+                        Return String.Format("{0:F" & CStr(digits - Len(CStr(Math.Abs(Result)))) & "}", Result)
                     Else
                         Return CStr(Result)
                     End If

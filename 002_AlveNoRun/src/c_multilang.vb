@@ -74,12 +74,12 @@ Public Class c_multilang
             ' The resource is adopted only when it exists and reads as non-empty text; otherwise
             ' this name and sourceString keep their previous values.
             Dim currentAssembly As System.Reflection.Assembly = System.Reflection.Assembly.GetExecutingAssembly()
-            Dim found = currentAssembly.GetManifestResourceNames().Contains(value, StringComparer.OrdinalIgnoreCase)
+            Dim found = currentAssembly.GetManifestResourceNames().FirstOrDefault(Function(n) String.Equals(n, value, StringComparison.OrdinalIgnoreCase))
 
             Dim returnString As String
-            If found Then
+            If found IsNot Nothing Then
                 Try
-                    returnString = StreamToString(currentAssembly.GetManifestResourceStream(value))
+                    returnString = StreamToString(currentAssembly.GetManifestResourceStream(found))
 
                 Catch ex As Exception
                     returnString = ""
@@ -241,6 +241,7 @@ Verlassen:
             If setlangCheckList.Contains(UCase(DEFAULT_LANGUAGESTRING)) Then
                 p_langSaved = DEFAULT_LANGUAGESTRING
                 setLang = DEFAULT_LANGUAGE_ERROR
+                fillStrings()
                 Exit Function
             End If
         End If

@@ -246,6 +246,9 @@ Public Class CommandLineTests
             Directory.CreateDirectory(Path.GetDirectoryName(offered))
             Directory.CreateDirectory(Path.GetDirectoryName(registered))
             File.Copy(Path.Combine(app.RunDir, "WMSecure.dll"), offered)
+            ' Further DLLs of the version folder, before and after FM20.dll, leave the backup alone.
+            File.Copy(Path.Combine(app.RunDir, "Excel.dll"), Path.Combine(app.InstallDir, "redist", "FM20", "1", "a.dll"))
+            File.Copy(Path.Combine(app.RunDir, "Excel.dll"), Path.Combine(app.InstallDir, "redist", "FM20", "1", "z.dll"))
             File.Copy(Path.Combine(app.RunDir, "Trinet.Networking.dll"), registered)
             app.SetValue("ClassesRoot", "TypeLib\{0D452EE1-E08F-101A-852E-02608C4D0BB4}\2.0\0\win32", "", registered)
             Dim uacActions As String = Path.Combine(app.InstallDir, "UAC_Actions.exe")
@@ -259,7 +262,7 @@ Public Class CommandLineTests
             app.Press("^Neue Datei Registrieren \?$", "Return")
             Assert.Equal(0, app.Finish())
             Assert.Equal(File.ReadAllBytes(offered), File.ReadAllBytes(registered))
-            Assert.True(File.Exists(registered & ".ori"))
+            Assert.Equal(File.ReadAllBytes(Path.Combine(app.RunDir, "Trinet.Networking.dll")), File.ReadAllBytes(registered & ".ori"))
             Assert.Contains("registering " & registered & " is not possible here", app.Output.ToString)
         End Using
     End Sub

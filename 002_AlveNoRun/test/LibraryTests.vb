@@ -34,6 +34,7 @@ Public Class LibraryTests
         ' An unknown language falls back to DE.
         Assert.Equal(0, ml.setLang("FR"))
         Assert.Equal("DE", ml.getLang)
+        Assert.Equal("Speichern", ml.ml("SAVE"))
         Assert.Equal(2, New c_multilang().setFileAndLang(Path.Combine(folder, "none.txt")))
     End Sub
 
@@ -113,6 +114,8 @@ Public Class LibraryTests
         Assert.Equal(0.0, Basics.SetSigFigs(0.00000000001, 3))
         Assert.Equal("12.00", Basics.SetSigFigsString(12, 4))
         Assert.Equal("3.14", Basics.SetSigFigsString(3.14159, 3))
+        Assert.Equal("-3.14", Basics.SetSigFigsString(-3.14159, 3))
+        Assert.Equal("0.00457", Basics.SetSigFigsString(0.004567, 3))
         Assert.Equal("0", Basics.SetSigFigsString(0.00001, 3))
     End Sub
 
