@@ -109,7 +109,6 @@ Public Class Basics
                 Catch win32ex As ComponentModel.Win32Exception
                     exit_ErrorCode = win32ex.NativeErrorCode
                     exit_Message = win32ex.Message
-                    Dim HRESULT As Integer = win32ex.NativeErrorCode 'HResult seems not to be supported by .Net Framework Version < 4.5
                 End Try
             Next
         End With
@@ -268,7 +267,7 @@ Public Class Basics
 
         Dim path64 As String = String.Format("TypeLib\{0}\2.0\0\win32", classid) '64bit: HKEY_CLASSES_ROOT\
         Dim path32 As String = String.Format("Software\Classes\TypeLib\{0}\2.0\0\win32", classid) ' 32bit: HKEY_LOCAL_MACHINE\ ...
-        Dim Combo As String = String.Empty
+        Dim registeredFM20File As String = String.Empty
 
         Dim fixVersions As New Dictionary(Of String, String) 'dictionary with versions of fm20.dll files available
         Dim fixVersionPath As New Dictionary(Of String, String) 'dictionary with paths to fm20.dll files available
@@ -324,15 +323,16 @@ Public Class Basics
             Try
                 ' The default value of the win32 subkey holds the full path of the registered
                 ' FM20.dll. A missing key makes OpenSubKey return Nothing and the call throw,
-                ' so Combo stays empty and the HKLM Software\Classes location is tried next.
-                Combo = CType(Registry.ClassesRoot.OpenSubKey(path64).GetValue(""), String)
+                ' so registeredFM20File stays empty and the HKLM Software\Classes location is
+                ' tried next.
+                registeredFM20File = CType(Registry.ClassesRoot.OpenSubKey(path64).GetValue(""), String)
 
             Catch
             End Try
 
-            If Combo = "" Then
+            If registeredFM20File = "" Then
                 Try
-                    Combo = CType(Registry.LocalMachine.OpenSubKey(path32).GetValue(""), String)
+                    registeredFM20File = CType(Registry.LocalMachine.OpenSubKey(path32).GetValue(""), String)
 
                 Catch ex As Exception
                 End Try
@@ -343,22 +343,18 @@ Public Class Basics
             'get version of found file
             Dim foundFM20 As New Version
 
-            If IO.File.Exists(Combo) Then
-                Dim foundFM20filetime As Date = FileDateTime(Combo)
-
+            If IO.File.Exists(registeredFM20File) Then
                 Dim fm20DLLversion As FileVersionInfo
-                fm20DLLversion = FileVersionInfo.GetVersionInfo(Combo)
+                fm20DLLversion = FileVersionInfo.GetVersionInfo(registeredFM20File)
                 foundFM20 = New Version(fm20DLLversion.FileVersion)
             End If
-
-            Dim verInfo As Version = foundFM20
 
             ' The user types the major version to install; it must match a key of
             ' fixVersionPath, otherwise nothing is copied. The default answer is the last key
             ' added. With no versions found, Keys.Last throws and the outer Catch shows its
             ' message instead of the prompt.
-            Dim neededVersion As String = InputBox(String.Format("Installiert: {0}" & vbCrLf & "Version: {1}" & vbCrLf & "M" &
-                                                                 "ögliche Versionen:" & vbCrLf & "{2}" & vbCrLf & "{3}", Combo, verInfo.ToString,
+            Dim neededVersion As String = InputBox(String.Format("Installiert: {0}" & vbCrLf & "Version: {1}" & vbCrLf & "Mögliche Versionen:" & vbCrLf & "{2}" & vbCrLf & "{3}",
+                                                                 registeredFM20File, foundFM20.ToString,
                                                                  String.Join(vbCrLf, fixVersions.Values), String.Join(", ", fixVersions.Keys),
                                                                  273, "Datei wird kopiert"),
                                                    "Status MS Forms Bibliothek", fixVersions.Keys.Last)
@@ -375,7 +371,7 @@ Public Class Basics
                 fm20Files = IO.Directory.GetFiles(fixVersionPath.Item(neededVersion), "*.dll")
 
                 For Each fm20File As String In fm20Files
-                    Dim registerFile As String = IO.Path.Combine(IO.Path.GetDirectoryName(Combo), IO.Path.GetFileName(fm20File))
+                    Dim registerFile As String = IO.Path.Combine(IO.Path.GetDirectoryName(registeredFM20File), IO.Path.GetFileName(fm20File))
                     Dim doCopy As Boolean = False
                     Dim doRegister As Boolean = False
 
@@ -433,12 +429,12 @@ SKIPCURRENTFILE:
                         ' The three helper runs happen strictly one after another because
                         ' shellExecute waits for each UAC_Actions.exe run to end: backup
                         ' first, then the copy, then the registration. The first copy is
-                        ' preceded by copying the registered FM20.dll (Combo) to Combo plus
+                        ' preceded by copying the registered FM20.dll to the same name plus
                         ' ".ori", so the backup keeps the original; the file at registerFile
                         ' gets no backup of its own.
                         If forms20FileOld = "" Then
-                            forms20FileOld = Combo + ".ori"
-                            runAsAdmin(String.Format("-copy ""{0}"" ""{1}""", Combo, forms20FileOld))
+                            forms20FileOld = registeredFM20File + ".ori"
+                            runAsAdmin(String.Format("-copy ""{0}"" ""{1}""", registeredFM20File, forms20FileOld))
                         End If
                         runAsAdmin(String.Format("-copy ""{0}"" ""{1}""", fm20File, registerFile))
                         If doRegister Then
@@ -593,18 +589,13 @@ QUICKEXIT:
             Else
                 'since we perform the manipulations on the number as a positive check if the current number is negative
                 'and make it positive at the same time
-                Dim _
-                Negating _
-                As Boolean = False
+                Dim Negating As Boolean = False
                 If d < 0 Then
-                    _
                     Negating = True
                     d = Math.Abs(d)
                 End If
                 'Cast to decimal
-                Dim _
-                Tens _
-                As Decimal = CDec(Math.Pow(10, Math.Floor(Math.Log10(Math.Abs(d))) + 1))
+                Dim Tens As Decimal = CDec(Math.Pow(10, Math.Floor(Math.Log10(Math.Abs(d))) + 1))
                 ' Tens is the power of ten just above |d|, so d / Tens lies in [0.1, 1), and
                 ' rounding it to digits decimals keeps digits significant figures. Example: d
                 ' = 1234.5, digits = 2 gives Log10 3.09, Tens = 10^4, 0.12345 rounds to 0.12,
@@ -612,9 +603,7 @@ QUICKEXIT:
                 ' 0.457, result 0.00457. Math.Round on Decimal rounds midpoints to even and
                 ' accepts digits only from 0 to 28.
                 Result = Tens * Math.Round(CDec(d) / Tens, digits)
-                If Negating _
-                Then _
-                Result *= -1
+                If Negating Then Result *= -1
             End If
         End If
         Return Result '(Double)
@@ -649,23 +638,16 @@ QUICKEXIT:
             Else
                 'since we perform the manipulations on the number as a positive check if the current number is negative
                 'and make it positive at the same time
-                Dim _
-                Negating _
-                As Boolean = False
+                Dim Negating As Boolean = False
                 If d < 0 Then
-                    _
                     Negating = True
                     d = Math.Abs(d)
                 End If
                 'Cast to decimal
-                Dim _
-                Tens _
-                As Decimal = CDec(Math.Pow(10, Math.Floor(Math.Log10(Math.Abs(d))) + 1))
+                Dim Tens As Decimal = CDec(Math.Pow(10, Math.Floor(Math.Log10(Math.Abs(d))) + 1))
                 Result = Tens * Math.Round(CDec(d) / Tens, digits)
                 Dim digitsLeft As Integer
-                If Negating _
-                Then _
-                Result *= -1
+                If Negating Then Result *= -1
 
                 Dim round As Boolean
                 round = (Result = Math.Truncate(Result))
