@@ -276,7 +276,7 @@ Public Class AppStarter
         Dim mainWorkbookTableName As String = String.Empty
         Dim doFixIt As Boolean = True
         Dim argumentCounter As Integer = 0
-        Dim hwnd As IntPtr = New IntPtr(0)
+        Dim hwnd As IntPtr = IntPtr.Zero
         Dim closingExcel As Boolean = False
         Dim secondaryString As String = String.Empty
         Dim checkAddinRegistry As Boolean = True
@@ -349,128 +349,128 @@ Public Class AppStarter
                     ' Options are lowercased before matching, so they are case-insensitive, and
                     ' the add-in, DLL and regwarn values taken from them arrive in lower case.
                     arg = LCase(arg)
-                    If arg.StartsWith("-" & ARG_REQUIRE & ARG_DELIMITER) Then
-                        addinsToRegister.Add(arg.Substring(Len("-" & ARG_REQUIRE & ARG_DELIMITER)))
+                    If arg.StartsWith(ARG_PREFIX & ARG_REQUIRE & ARG_DELIMITER) Then
+                        addinsToRegister.Add(arg.Substring(Len(ARG_PREFIX & ARG_REQUIRE & ARG_DELIMITER)))
                         secondaryString += "requireAddins " + addinsToRegister.Last
                         ' -r: given alone still starts Excel, with just the add-ins.
                         If wmTask = wmTasks.doNothing Then wmTask = wmTasks.openExcelFile
                         argumentCounter += 1
-                    ElseIf arg.StartsWith("-" & ARG_INST_ADDIN & ARG_DELIMITER) Then
-                        requiredAddins.Add(arg.Substring(Len("-" & ARG_INST_ADDIN & ARG_DELIMITER)))
+                    ElseIf arg.StartsWith(ARG_PREFIX & ARG_INST_ADDIN & ARG_DELIMITER) Then
+                        requiredAddins.Add(arg.Substring(Len(ARG_PREFIX & ARG_INST_ADDIN & ARG_DELIMITER)))
                         secondaryString += "install Addins " + requiredAddins.Last
                         ' -instaddin replaces any task chosen so far.
                         wmTask = wmTasks.installAddins
                         argumentCounter += 1
-                    ElseIf arg.StartsWith("-" & ARG_FM20) Then
+                    ElseIf arg.StartsWith(ARG_PREFIX & ARG_FM20) Then
                         Basics.checkFM20Version(Nothing)
                         argumentCounter += 1
                         ' Application.Exit returns here, so the loop goes on with the remaining
                         ' arguments after the FM20 check.
                         System.Windows.Forms.Application.Exit()
-                    ElseIf arg.StartsWith("-" & ARG_CHECKDLL & ARG_DELIMITER) Then
-                        dllsTocheck.Add(arg.Substring(Len("-" & ARG_CHECKDLL & ARG_DELIMITER)))
+                    ElseIf arg.StartsWith(ARG_PREFIX & ARG_CHECKDLL & ARG_DELIMITER) Then
+                        dllsTocheck.Add(arg.Substring(Len(ARG_PREFIX & ARG_CHECKDLL & ARG_DELIMITER)))
                         secondaryString += "checkDLL " + dllsTocheck.Last
                         wmExcelOption = wmExcelOption Or wmExcelOptions.checkDLLs
                         argumentCounter += 1
 
-                    ElseIf arg.StartsWith("-" & ARG_NOFIX) Then
+                    ElseIf arg.StartsWith(ARG_PREFIX & ARG_NOFIX) Then
                         doFixIt = False
-                    ElseIf arg.Equals("-" & ARG_SILENT) Then
+                    ElseIf arg.Equals(ARG_PREFIX & ARG_SILENT) Then
                         silent = True
                         ' Hidden for the rest of parsing; AppStarter_Shown shows it again
                         ' afterwards.
                         Me.Visible = False
                         argumentCounter += 1
-                    ElseIf arg.Equals("-" & ARG_CHECKWMDLLs) Then
+                    ElseIf arg.Equals(ARG_PREFIX & ARG_CHECKWMDLLs) Then
                         secondaryString += "check AlveNo DLLs"
                         wmExcelOption = wmExcelOption Or wmExcelOptions.checkWMDLLs
                         argumentCounter += 1
-                    ElseIf arg.StartsWith("-" & ARG_REGWARN & ARG_DELIMITER) Then
-                        RequiredVersion = arg.Substring(Len("-" & ARG_REGWARN & ARG_DELIMITER))
+                    ElseIf arg.StartsWith(ARG_PREFIX & ARG_REGWARN & ARG_DELIMITER) Then
+                        RequiredVersion = arg.Substring(Len(ARG_PREFIX & ARG_REGWARN & ARG_DELIMITER))
                         secondaryString += "show registration warning for " & RequiredVersion
                         wmExcelOption = wmExcelOption Or wmExcelOptions.showRegistrationWarning
                         argumentCounter += 1
-                    ElseIf arg.Equals("-" & ARG_REGWARN) Then
+                    ElseIf arg.Equals(ARG_PREFIX & ARG_REGWARN) Then
                         RequiredVersion = ""
                         secondaryString += "show registration warning for " & RequiredVersion
                         wmExcelOption = wmExcelOption Or wmExcelOptions.showRegistrationWarning
                         argumentCounter += 1
-                    ElseIf arg.Equals("-" & ARG_FINDERROR) Then
+                    ElseIf arg.Equals(ARG_PREFIX & ARG_FINDERROR) Then
                         secondaryString += "Find-Error-Mode on"
                         p_findErrorModeActive = True
                         argumentCounter += 1
-                    ElseIf arg.Equals("-" & ARG_DEBUG) Then
+                    ElseIf arg.Equals(ARG_PREFIX & ARG_DEBUG) Then
                         secondaryString += "Debugmode on"
                         p_debugModeActive = True
                         argumentCounter += 1
-                    ElseIf arg.Equals("-" & ARG_TEST) Then
+                    ElseIf arg.Equals(ARG_PREFIX & ARG_TEST) Then
                         secondaryString += "test installation"
                         argumentCounter += 1
-                    ElseIf arg.Equals("-" & ARG_TESTURL) Then
+                    ElseIf arg.Equals(ARG_PREFIX & ARG_TESTURL) Then
                         secondaryString += "test installation+url "
                         argumentCounter += 1
-                    ElseIf arg.Equals("-" & ARG_INFO) Then
+                    ElseIf arg.Equals(ARG_PREFIX & ARG_INFO) Then
                         secondaryString += "info about userfile " & mainWorkbook
 
                         wmUserFileInfo = True
                         wmTask = wmTasks.handleWMUserFile
                         argumentCounter += 1
-                    ElseIf arg.StartsWith("-" & ARG_EXCELBITNESS) Then
+                    ElseIf arg.StartsWith(ARG_PREFIX & ARG_EXCELBITNESS) Then
                         secondaryString += "excel bitness (depriciated)"
                         argumentCounter += 1
-                    ElseIf arg.StartsWith("-" & ARG_EXCELVERSION) Then
+                    ElseIf arg.StartsWith(ARG_PREFIX & ARG_EXCELVERSION) Then
                         secondaryString += "require excel version (depriciated)"
                         wmExcelOption = wmExcelOption Or wmExcelOptions.requireVersion
                         argumentCounter += 1
-                    ElseIf arg.Equals("-" & ARG_EXCELCLOSE) Or arg.StartsWith("-" & ARG_EXCELCLOSE & ARG_DELIMITER) Then
+                    ElseIf arg.Equals(ARG_PREFIX & ARG_EXCELCLOSE) Or arg.StartsWith(ARG_PREFIX & ARG_EXCELCLOSE & ARG_DELIMITER) Then
                         secondaryString += "close excel"
                         closingExcel = True
                         wmTask = wmTask + wmTasks.closeExcel
                         argumentCounter += 1
-                    ElseIf arg.Equals("-" & ARG_EXCELKILL) Or arg.StartsWith("-" & ARG_EXCELKILL & ARG_DELIMITER) Then
+                    ElseIf arg.Equals(ARG_PREFIX & ARG_EXCELKILL) Or arg.StartsWith(ARG_PREFIX & ARG_EXCELKILL & ARG_DELIMITER) Then
                         secondaryString += "kill excel"
                         closingExcel = True
                         wmTask = wmTask + wmTasks.killExcel
                         argumentCounter += 1
-                    ElseIf arg.Equals("-" & ARG_EXCELKILLHIDDEN) Then
+                    ElseIf arg.Equals(ARG_PREFIX & ARG_EXCELKILLHIDDEN) Then
                         secondaryString += "kill hidden excel-instances"
                         doFixIt = False
                         wmTask = wmTask + wmTasks.killHiddenExcelInstances
                         argumentCounter += 1
-                    ElseIf arg.Equals("-" & ARG_REMOVESTOREDMETHOD) Then
+                    ElseIf arg.Equals(ARG_PREFIX & ARG_REMOVESTOREDMETHOD) Then
                         secondaryString += "remove stored method"
                         ' Saved at once, so the reset holds even if a later argument fails.
                         My.Settings.ExcelStartupMethod = c_WMExcel.eStartupMethod.methodToBeDetermined
                         My.Settings.Save()
                         argumentCounter += 1
-                    ElseIf arg.Equals("-" & ARG_EXCELNEWINSTANCE) Then
+                    ElseIf arg.Equals(ARG_PREFIX & ARG_EXCELNEWINSTANCE) Then
                         secondaryString += "force new excel instance"
                         wmExcelOption = wmExcelOption Or wmExcelOptions.forceNewInstance
                         argumentCounter += 1
 
-                    ElseIf arg.Equals("-" & ARG_DO_ADDIN_CHECKREG) Then
+                    ElseIf arg.Equals(ARG_PREFIX & ARG_DO_ADDIN_CHECKREG) Then
                         ' The flag is inverted: passing -doaddincheck sets it to False, and False
                         ' is what runs checkReg_EnableDisabledAddins below.
                         checkAddinRegistry = False
                         argumentCounter += 1
 
-                    ElseIf arg.Equals("-" & ARG_SKIP_COMADDIN_CHECK) Then
+                    ElseIf arg.Equals(ARG_PREFIX & ARG_SKIP_COMADDIN_CHECK) Then
                         skipComAddinCheck = True
                         argumentCounter += 1
 
-                    ElseIf arg.Equals("-" & ARG_LOAD_XLAM) Then
+                    ElseIf arg.Equals(ARG_PREFIX & ARG_LOAD_XLAM) Then
                         loadXLAM = True
                         argumentCounter += 1
 
-                    ElseIf arg.Equals("-" & ARG_HELP) Then
+                    ElseIf arg.Equals(ARG_PREFIX & ARG_HELP) Then
                         showHelp = True
                         argumentCounter += 1
 
-                    ElseIf arg.Equals("-" & ARG_KEEPWMOPEN) Then
+                    ElseIf arg.Equals(ARG_PREFIX & ARG_KEEPWMOPEN) Then
 
                         keepWMOpen = True
 
-                    ElseIf arg.Equals("-" & ARG_IGNORE_MS_STORE) Then
+                    ElseIf arg.Equals(ARG_PREFIX & ARG_IGNORE_MS_STORE) Then
                         ignoreMSStoreinstallations = True
 
                     Else
@@ -487,12 +487,12 @@ Public Class AppStarter
                 End If
 
                 If closingExcel Then
-                    Dim argArray() = Split(arg, ":")
+                    Dim argArray() = Split(arg, ARG_DELIMITER)
                     If argArray.Length > 1 Then
                         Try
                             hwnd = New IntPtr(CInt(argArray(1)))
                         Catch ex As Exception
-                            hwnd = New IntPtr(0)
+                            hwnd = IntPtr.Zero
                         End Try
                     End If
 
@@ -617,7 +617,7 @@ Public Class AppStarter
                                                     proc.FileName = Application.ExecutablePath
                                                     ' The relaunch gets only this add-in's argument,
                                                     ' quoted; other arguments of this run are not passed on.
-                                                    proc.Arguments = """-" & ARG_INST_ADDIN & ":" & myAddin & """"
+                                                    proc.Arguments = """" & ARG_PREFIX & ARG_INST_ADDIN & ARG_DELIMITER & myAddin & """"
                                                     proc.Verb = "runas"
                                                     Process.Start(proc)
                                                     Application.Exit()
@@ -663,7 +663,7 @@ Public Class AppStarter
                                     proc.UseShellExecute = True
                                     proc.WorkingDirectory = Environment.CurrentDirectory
                                     proc.FileName = Application.ExecutablePath
-                                    proc.Arguments = """-" & ARG_INST_ADDIN & ":" & myAddin & """"
+                                    proc.Arguments = """" & ARG_PREFIX & ARG_INST_ADDIN & ARG_DELIMITER & myAddin & """"
                                     proc.Verb = "runas"
                                     Process.Start(proc)
                                     Application.Exit()
@@ -975,8 +975,7 @@ Public Class AppStarter
                         newMilestone = "h.5"
                     End If
 
-                    Dim userFileName As String = String.Empty
-                    userFileName = Basics.Paths.replacePathByDisplayNames(mainWorkbook)
+                    Dim userFileName As String = Basics.Paths.replacePathByDisplayNames(mainWorkbook)
 
                     If wmUserFileInfo Then
                         Me.line1 = String.Format(vbML.ml("WMR_dUserFile", "Display information for Userfile {0}"), userFileName)
@@ -1021,13 +1020,13 @@ Public Class AppStarter
                             ' shown below.
                             If wmUser.installUserFile(mainWorkbook) Then
                                 Me.line2 = vbML.ml("WMR_UFileInstOK", "Userfile Installed")
-                                PictureBox2.Image = (SystemIcons.Information.ToBitmap)
+                                PictureBox2.Image = SystemIcons.Information.ToBitmap
                                 PictureBox2.Visible = True
                             End If
                         Catch ex As System.Exception
                             Me.line1 = String.Format(vbML.ml("WMR_UserFileKO", "Error installing Userfile {0}"), userFileName)
-                            Me.line2 = ex.Message.ToString
-                            PictureBox2.Image = (SystemIcons.Error.ToBitmap)
+                            Me.line2 = ex.Message
+                            PictureBox2.Image = SystemIcons.Error.ToBitmap
                             PictureBox2.Visible = True
                         End Try
 
@@ -1158,7 +1157,7 @@ Public Class AppStarter
         If Not My.Settings.DoNotShowAgain.Contains(fingerPrint) Then
             Me.line1 = warningMessage
             Me.line2 = warningDetails
-            PictureBox2.Image = (SystemIcons.Warning.ToBitmap)
+            PictureBox2.Image = SystemIcons.Warning.ToBitmap
             PictureBox2.Visible = True
             CheckBox1.Visible = showDoNotAnswerAgain
             CheckBox1.Text = vbML.ml("WMR_dnsa", "nicht mehr anzeigen")
@@ -1185,7 +1184,7 @@ Public Class AppStarter
     Private Sub XLLocator_errorOccured(ByVal errorMessage As String, ByVal errorDetails As String) Handles XLLocator.errorOccured
         Me.line1 = errorMessage
         Me.line2 = errorDetails
-        PictureBox2.Image = (SystemIcons.Error.ToBitmap)
+        PictureBox2.Image = SystemIcons.Error.ToBitmap
         PictureBox2.Visible = True
         btnOK.Visible = True
         Refresh()
