@@ -90,8 +90,6 @@ Public Class c_multilang
                 End If
             End If
 
-            currentAssembly = Nothing
-
         End Set
     End Property
 
@@ -100,8 +98,7 @@ Public Class c_multilang
         ' ASCII decoding turns every byte above 127 into "?", so resource texts must be plain
         ' ASCII.
         Using tr = New System.IO.StreamReader(myStream, System.Text.Encoding.ASCII)
-            Dim resultString = tr.ReadToEnd()
-            Return resultString
+            Return tr.ReadToEnd()
         End Using
     End Function
 
@@ -109,8 +106,7 @@ Public Class c_multilang
 
     Public ReadOnly Property langFiles() As String
         Get
-            Dim tempString As String = String.Join(", ", p_langFileNames.ToArray)
-            Return tempString
+            Return String.Join(", ", p_langFileNames.ToArray)
         End Get
     End Property
 
@@ -194,9 +190,9 @@ Public Class c_multilang
 
         If p_langFileNames.Count > 0 Then
             Select Case setLang(langString)
-                Case -1 : setFileAndLang = -1 : GoTo Verlassen
-                Case 0 : setFileAndLang = 0 : GoTo Verlassen
-                Case 1 : setFileAndLang = 1 : GoTo Verlassen
+                Case TEXT_FOUND : setFileAndLang = TEXT_FOUND : GoTo Verlassen
+                Case DEFAULT_LANGUAGE_ERROR : setFileAndLang = DEFAULT_LANGUAGE_ERROR : GoTo Verlassen
+                Case NO_TEXT_FOUND : setFileAndLang = NO_TEXT_FOUND : GoTo Verlassen
             End Select
         End If
 
@@ -204,8 +200,7 @@ Verlassen:
     End Function
 
     Public Function getLang() As String
-        Dim back As String = p_langSaved
-        Return back
+        Return p_langSaved
     End Function
 
 #Region "Language"
@@ -252,9 +247,7 @@ Verlassen:
 #Region "Keys and values"
 
     Public Function keyLookup(key As String) As String
-        Dim back As String
-        back = ml(key)
-        Return back
+        Return ml(key)
     End Function
 
     ''' <summary>
@@ -336,7 +329,6 @@ Verlassen:
     Public Function fillForm(ByRef v_myForm As Object) As Boolean
 
         Dim enumerator As Object
-        Dim myForm = v_myForm
 
         ' The tag format is "[ml:KEY]" or "[ml:KEY|suffix]". For "[ml:SAVE]" the key is Mid(Tag,
         ' 5, 4) = "SAVE". The current Caption is passed as default text and the part after "|" is
@@ -378,7 +370,7 @@ Verlassen:
         ' Controls are visited whatever the form's own tag says. An exception here ends the walk
         ' for the remaining controls.
         Try
-            For Each enumerator In myForm.Controls
+            For Each enumerator In v_myForm.Controls
                 tagtag(enumerator)
             Next
         Catch ex As Exception
@@ -446,8 +438,8 @@ Verlassen:
     ''' is not listed.
     ''' </summary>
     Public Function getLangs() As String
-        Dim s_neededTitle As String
-        Dim i_neededLines As Integer = 0
+        Dim s_line As String
+        Dim i_langLines As Integer = 0
 
         Dim temp_langs As New List(Of String)
 
@@ -457,15 +449,15 @@ Verlassen:
                     Dim FileExtension As String = IO.Path.GetExtension(myFileName).ToLower
                     Using reader As New System.IO.StreamReader(myFileName, System.Text.Encoding.Default)
                         Do
-                            s_neededTitle = reader.ReadLine()
-                            If FileExtension = ".txd" Then s_neededTitle = tcrypt(s_neededTitle)
-                            Dim myLine As String() = Split(Left(s_neededTitle, 29), ".")
-                            If UBound(myLine) - LBound(myLine) + 1 >= 3 Then
-                                If temp_langs.Contains(UCase(myLine(1))) = False Then temp_langs.Add(UCase(myLine(1)))
-                                i_neededLines += 1
+                            s_line = reader.ReadLine()
+                            If FileExtension = ".txd" Then s_line = tcrypt(s_line)
+                            Dim keyParts As String() = Split(Left(s_line, 29), ".")
+                            If UBound(keyParts) - LBound(keyParts) + 1 >= 3 Then
+                                If temp_langs.Contains(UCase(keyParts(1))) = False Then temp_langs.Add(UCase(keyParts(1)))
+                                i_langLines += 1
                             End If
 
-                            If reader.EndOfStream Or i_neededLines >= 250 Then Exit Do
+                            If reader.EndOfStream Or i_langLines >= 250 Then Exit Do
                         Loop
                     End Using
                 End If
@@ -473,17 +465,17 @@ Verlassen:
         End If
 
         If sourceString IsNot Nothing Then
-            i_neededLines = 0
+            i_langLines = 0
 
             ' Only CR LF ends a line; a text with bare LF is read as one line and yields at most
             ' one entry.
             For Each myLine In Split(sourceString, vbCrLf)
-                Dim myKeyValuePair As String() = Split(Left(myLine, 29), ".")
-                If UBound(myKeyValuePair) - LBound(myKeyValuePair) + 1 >= 3 Then
-                    If temp_langs.Contains(UCase(myKeyValuePair(1))) = False Then temp_langs.Add(UCase(myKeyValuePair(1)))
-                    i_neededLines += 1
+                Dim keyParts As String() = Split(Left(myLine, 29), ".")
+                If UBound(keyParts) - LBound(keyParts) + 1 >= 3 Then
+                    If temp_langs.Contains(UCase(keyParts(1))) = False Then temp_langs.Add(UCase(keyParts(1)))
+                    i_langLines += 1
                 End If
-                If i_neededLines >= 250 Then Exit For
+                If i_langLines >= 250 Then Exit For
             Next
         End If
 
@@ -494,7 +486,7 @@ Verlassen:
         getValueFromFile = EMPTY_STRING
         Dim s_line As String
         Dim s_contents As String
-        Dim neededLines As String()
+        Dim keyParts As String()
         Try
             For Each fileName As String In p_langFileNames
                 Dim FileExtension As String = IO.Path.GetExtension(fileName).ToLower
@@ -503,11 +495,11 @@ Verlassen:
                         s_line = reader.ReadLine()
                         If FileExtension = ".txd" Then s_line = tcrypt(s_line)
                         s_contents = Mid(s_line, 30)
-                        neededLines = Split(Left(s_line, 29), ".")
+                        keyParts = Split(Left(s_line, 29), ".")
 
-                        If UBound(neededLines) - LBound(neededLines) + 1 >= 3 Then
-                            If Trim(UCase(neededLines(1))) = Trim(UCase(getLang())) Then
-                                If Trim(UCase(neededLines(2))) = Trim(UCase(key)) Then
+                        If UBound(keyParts) - LBound(keyParts) + 1 >= 3 Then
+                            If Trim(UCase(keyParts(1))) = Trim(UCase(getLang())) Then
+                                If Trim(UCase(keyParts(2))) = Trim(UCase(key)) Then
                                     getValueFromFile = replaceControlChars(s_contents)
                                     Exit Do
                                 End If
@@ -599,12 +591,12 @@ Verlassen:
     Private Function splitLine(line As String, ByRef key As String, ByRef contents As String) As Boolean
         Dim s_longKey As String
         Dim s_contents As String
-        Dim neededLines As String()
+        Dim keyParts As String()
         s_contents = Mid(line, 30)
-        neededLines = Split(Left(line, 29), ".")
-        If UBound(neededLines) - LBound(neededLines) + 1 >= 3 Then
-            If Trim(UCase(neededLines(1))) = Trim(UCase(getLang())) Then
-                s_longKey = neededLines(2)
+        keyParts = Split(Left(line, 29), ".")
+        If UBound(keyParts) - LBound(keyParts) + 1 >= 3 Then
+            If Trim(UCase(keyParts(1))) = Trim(UCase(getLang())) Then
+                s_longKey = keyParts(2)
                 key = Trim(UCase(s_longKey))
                 contents = replaceControlChars(s_contents)
                 Return True
@@ -658,8 +650,8 @@ Verlassen:
     Public Function MLTag(mlText As String) As String
         If UCase(Left(mlText, 3)) = "ML:" Then
             Dim tempText As String = Mid(mlText, 4)
-            Dim tempSepIndex = CStr(InStr(tempText, ","))
-            If CDbl(tempSepIndex) > 0 Then
+            Dim tempSepIndex = InStr(tempText, ",")
+            If tempSepIndex > 0 Then
                 Return ml(Left(tempText, tempSepIndex - 1), Mid(tempText, tempSepIndex + 1))
             Else
                 tempText = ml(tempText)
