@@ -90,12 +90,7 @@ Public Class c_wmUser
     ''' <returns>Verzeichnisse, bekannter Verzeichnisse wurden durch Kürzel ersetzt.</returns>
     Public Function ReplaceByKnownFolderNames(ByVal foldername) As String
         '----------------------------------------------------------------//
-        Dim returnValue As String
-
-
-        returnValue = Basics.Paths.replacePathByDisplayNames(foldername)
-
-        ReplaceByKnownFolderNames = returnValue
+        ReplaceByKnownFolderNames = Basics.Paths.replacePathByDisplayNames(foldername)
     End Function
 
 #End Region
@@ -433,20 +428,14 @@ Public Class c_wmUser
 
     Public ReadOnly Property Folders_CommonDocuments As String
         Get
-            Dim id As String
-            id = Environment.GetFolderPath(Environment.SpecialFolder.CommonDocuments)
-
-            Return id
+            Return Environment.GetFolderPath(Environment.SpecialFolder.CommonDocuments)
         End Get
     End Property
 
 
     Public Property Folders_UserDocuments As String
         Get
-            Dim id As String
-            id = Environment.GetFolderPath(Environment.SpecialFolder.Personal)
-
-            Return id
+            Return Environment.GetFolderPath(Environment.SpecialFolder.Personal)
         End Get
         Set(value As String)
         End Set
