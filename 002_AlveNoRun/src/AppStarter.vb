@@ -385,12 +385,12 @@ Public Class AppStarter
                         secondaryString += "check AlveNo DLLs"
                         wmExcelOption = wmExcelOption Or wmExcelOptions.checkWMDLLs
                         argumentCounter += 1
-                    ElseIf arg.StartsWith(ARG_PREFIX & ARG_REGWARN & ARG_DELIMITER) Then
-                        RequiredVersion = arg.Substring(Len(ARG_PREFIX & ARG_REGWARN & ARG_DELIMITER))
+                    ElseIf arg.StartsWith("-" & ARG_REGWARN & ARG_DELIMITER) Then
+                        RequiredVersion = arg.Substring(Len("-" & ARG_REGWARN & ARG_DELIMITER))
                         secondaryString += "show registration warning for " & RequiredVersion
                         wmExcelOption = wmExcelOption Or wmExcelOptions.showRegistrationWarning
                         argumentCounter += 1
-                    ElseIf arg.Equals(ARG_PREFIX & ARG_REGWARN) Then
+                    ElseIf arg.Equals("-" & ARG_REGWARN) Then
                         RequiredVersion = ""
                         secondaryString += "show registration warning for " & RequiredVersion
                         wmExcelOption = wmExcelOption Or wmExcelOptions.showRegistrationWarning
